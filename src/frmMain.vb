@@ -75,6 +75,10 @@ Public Class frmMain
             frmSwReg.openSocket()
         Catch ex As Exception
         End Try
+        hotkeyPrintScreen = New HotKey(0, Keys.PrintScreen)
+        AddHandler hotkeyPrintScreen.Pressed, AddressOf btnOutput_Click
+        hotkeyCtrlPrintScreen = New HotKey(HotKey.MOD_CONTROL, Keys.PrintScreen)
+        AddHandler hotkeyCtrlPrintScreen.Pressed, AddressOf hotkeyCtrlPrintScreen_Pressed
 
         If frmSwReg.bLicenseKey Then
 
@@ -96,8 +100,16 @@ Public Class frmMain
         Try
             saveData()
             frmSwReg.closeSocket()
+            hotkeyPrintScreen.Dispose()
+            hotkeyCtrlPrintScreen.Dispose()
         Catch ex As Exception
         End Try
+    End Sub
+
+    Private Sub hotkeyCtrlPrintScreen_Pressed(sender As Object, e As EventArgs)
+        bCaptureActiveWindow = True
+        btnOutput_Click(sender, e)
+        bCaptureActiveWindow = False
     End Sub
 
     Private Sub printScreen(ByVal Index As Integer)
@@ -388,7 +400,11 @@ Public Class frmMain
             End If
         End If
 
-        printScreen(monitorIndex)
+        If bCaptureActiveWindow Then
+            printWindow()
+        Else
+            printScreen(monitorIndex)
+        End If
         printImage()
         Me.Visible = True
     End Sub
