@@ -14,7 +14,7 @@ Public Class frmMain
     ''' <summary>
     ''' Output folder for PNG files, under the user's Pictures folder. It is created on first use.
     ''' </summary>
-    Public sDir3 As String = Environment.GetFolderPath(Environment.SpecialFolder.MyPictures) & "\らくらく画面印刷"
+    Public sDir3 As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyPictures), "らくらく画面印刷")
     Public iMargin As Integer = 15
     Public iSegX As Integer = 0
     Public iSegY As Integer = 0
@@ -51,8 +51,8 @@ Public Class frmMain
     ByRef lpRect As RECT) _
     As Integer
 
-    Declare Auto Function FindWindow Lib "user32.dll" Alias "FindWindow" (ByVal lpClassName As String, _
-    ByVal lpWindowName As String) As IntPtr
+    Declare Auto Function FindWindow Lib "user32.dll" Alias "FindWindow" (<MarshalAs(UnmanagedType.LPTStr)> ByVal lpClassName As String, _
+    <MarshalAs(UnmanagedType.LPTStr)> ByVal lpWindowName As String) As IntPtr
 
     Declare Function SetForegroundWindow Lib "user32.dll" Alias "SetForegroundWindow" _
     (ByVal hWnd As IntPtr) As Boolean
@@ -212,7 +212,7 @@ Public Class frmMain
                 End If
                 ' Names are timestamped to the second, so two saves within the same second map to
                 ' the same file name.
-                myBitmap2.Save(sDir3 & "\" & Format(Now(), "yyyy年MM月dd日HH時mm分ss秒") & ".png", ImageFormat.Png)
+                myBitmap2.Save(Path.Combine(sDir3, Format(Now(), "yyyy年MM月dd日HH時mm分ss秒") & ".png"), ImageFormat.Png)
             Else
                 ' Static across calls, so a second output request while the printer dialog is open
                 ' returns without printing.
