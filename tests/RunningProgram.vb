@@ -70,7 +70,7 @@ Public Class RunningProgram
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If thread.IsAlive Then
-            Main.BeginInvoke(New Action(AddressOf Main.Close))
+            Main.BeginInvoke(New Action(AddressOf Application.Exit))
             Ended()
         End If
         IO.Directory.Delete(DataDir, True)
