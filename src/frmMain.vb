@@ -292,6 +292,11 @@ Public Class frmMain
             intSegY = CInt(iSegY * 10 / 2.54)
             intWidth = e.PageBounds.Width - intMarginX * 2
             intHeight = e.PageBounds.Height - intMarginX * 2
+            ' Mono reports a landscape page's bounds upright, so they are turned here.
+            If e.PageSettings.Landscape And intWidth < intHeight Then
+                intWidth = e.PageBounds.Height - intMarginX * 2
+                intHeight = e.PageBounds.Width - intMarginX * 2
+            End If
             dblDstRatio = intHeight / intWidth
             dblSrcRatio = picMain.Image.Height / picMain.Image.Width
             intOffsetPos = 0
