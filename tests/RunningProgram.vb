@@ -42,6 +42,8 @@ Public Class RunningProgram
                                    started.Set()
                                End Sub
         Global.ImagePrint.My.MyApplication.Main(New String() {})
+        ' Closes what the program left open, such as the registration window, when it ended by itself.
+        Application.Exit()
     End Sub
 
     Private Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
