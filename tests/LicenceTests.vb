@@ -3,8 +3,12 @@ Imports System.Net.Sockets
 Public Class LicenceTests
     Private Shared Sub TypeKeys(ByVal p As RunningProgram, ByVal text As String)
         Process.Start("xdotool", "windowfocus --sync " & p.Run(Function() p.Reg.Handle).ToString()).WaitForExit()
+        ' The program takes the X focus event in its own time; the key box is focused after it.
+        Threading.Thread.Sleep(500)
         p.Run(Function() p.Reg.txtKey1.Focus())
-        Process.Start("xdotool", "type --delay 50 " & text).WaitForExit()
+        ' Ctrl is pressed and let go first: Mono can miss the release of Ctrl+PrintScreen's Ctrl while the hot
+        ' key grab holds the keyboard, and would then take the digits as Ctrl+digit.
+        Process.Start("xdotool", "key ctrl type --delay 50 " & text).WaitForExit()
         Threading.Thread.Sleep(500)
     End Sub
 
