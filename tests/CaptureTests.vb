@@ -9,13 +9,18 @@ Public Class CaptureTests
                      End Function)
     End Function
 
+    ''' <summary>A license.dat with no key and the given use count.</summary>
+    Public Shared Function LicenseData(ByVal count As Integer) As String
+        Return String.Concat(Enumerable.Repeat(vbCrLf, 5)) & count & vbCrLf
+    End Function
+
     Public Shared Function UseCount(ByVal p As RunningProgram) As Integer
         Return Integer.Parse(IO.File.ReadAllLines(IO.Path.Combine(p.DataDir, "license.dat"))(5))
     End Function
 
     <Fact>
     Public Sub ScreenIsSavedAsPngInOutputFolderAndCounted()
-        Using p As New RunningProgram("" & vbCrLf & "" & vbCrLf & "" & vbCrLf & "" & vbCrLf & "" & vbCrLf & "3" & vbCrLf)
+        Using p As New RunningProgram(LicenseData(3))
             ShowCover(p, Screen.PrimaryScreen.Bounds)
             p.Run(Sub()
                       p.Main.rdoFile.Checked = True

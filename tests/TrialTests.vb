@@ -1,11 +1,7 @@
 Public Class TrialTests
-    Private Shared Function LicenseData(ByVal count As Integer) As String
-        Return String.Concat(Enumerable.Repeat(vbCrLf, 5)) & count & vbCrLf
-    End Function
-
     <Fact>
     Public Sub OutputPast25ShowsLimitMessageAndRegistrationWindow()
-        Using p As New RunningProgram(LicenseData(24))
+        Using p As New RunningProgram(CaptureTests.LicenseData(24))
             CaptureTests.ShowCover(p, Screen.PrimaryScreen.Bounds)
             p.Run(Sub()
                       p.Main.rdoFile.Checked = True
@@ -22,7 +18,7 @@ Public Class TrialTests
 
     <Fact>
     Public Sub NotNowHidesBelow35AndAsksToQuitFrom35()
-        Using p As New RunningProgram(LicenseData(34))
+        Using p As New RunningProgram(CaptureTests.LicenseData(34))
             p.Run(Sub()
                       p.Reg.Visible = True
                       p.Reg.btnCancel.PerformClick()
