@@ -41,6 +41,12 @@ Public Class frmMain
     ByVal hwnd As IntPtr) _
     As IntPtr
 
+    Private Declare Function ReleaseDC _
+    Lib "user32.dll" ( _
+    ByVal hwnd As IntPtr, _
+    ByVal hdc As IntPtr) _
+    As Integer
+
     Private Declare Function GetForegroundWindow _
     Lib "user32.dll" () _
     As IntPtr
@@ -149,6 +155,7 @@ Public Class frmMain
         End If
         ' 描画リソースの解放
         g.Dispose()
+        If picMain.Image IsNot Nothing Then picMain.Image.Dispose()
         picMain.Image = myBitmap
     End Sub
     Private Sub printWindow()
@@ -166,6 +173,8 @@ Public Class frmMain
                          New Point(0, 0), myBitmap2.Size)
         ' 描画リソースの解放
         g.Dispose()
+        ReleaseDC(hWnd2, hDC)
+        If picMain.Image IsNot Nothing Then picMain.Image.Dispose()
         picMain.Image = myBitmap2
         g.Dispose()
     End Sub

@@ -140,6 +140,12 @@ Window GetWindowDC(Window hwnd)
     return hwnd;
 }
 
+/* The device context is the window itself, so there is nothing to release. */
+int ReleaseDC(Window hwnd, Window hdc)
+{
+    return 1;
+}
+
 int GetWindowRect(Window hwnd, RECT *rect)
 {
     int ok = 0;
