@@ -120,11 +120,9 @@ Public Class frmMain
 
     Private Sub printScreen(ByVal Index As Integer)
         'キャプチャするスクリーン領域を作成する。
-        Dim scr As Screen
         Dim intCaptWidth As Integer
         Dim intCaptHeight As Integer
         Dim scrBounds As Rectangle
-        Dim prtBounds As Rectangle
         Dim ptStartP As System.Drawing.Point
         Dim myBitmap As Bitmap
         Dim g As Graphics
@@ -146,11 +144,10 @@ Public Class frmMain
             'スクリーンの境界を得る。
             scrBounds = System.Windows.Forms.Screen.AllScreens(Index).Bounds
             intCaptWidth = scrBounds.Width
-            prtBounds = System.Windows.Forms.Screen.AllScreens(Index).Bounds
-            intCaptHeight = prtBounds.Height
+            intCaptHeight = scrBounds.Height
             myBitmap = New Bitmap(intCaptWidth, intCaptHeight)
             g = Graphics.FromImage(myBitmap)
-            ptStartP = System.Windows.Forms.Screen.AllScreens(Index).Bounds.Location()
+            ptStartP = scrBounds.Location
             g.CopyFromScreen(ptStartP, New Point(0, 0), myBitmap.Size)
         End If
         ' 描画リソースの解放
@@ -176,7 +173,6 @@ Public Class frmMain
         ReleaseDC(hWnd2, hDC)
         If picMain.Image IsNot Nothing Then picMain.Image.Dispose()
         picMain.Image = myBitmap2
-        g.Dispose()
     End Sub
 
     Private Sub printImage()
