@@ -160,38 +160,38 @@ Public Class frmMain
         If hWnd.Equals(IntPtr.Zero) = False Then
             SetForegroundWindow(hWnd)
         End If
-        Dim hWnd2 As IntPtr = GetForegroundWindow()
-        Dim hDC As IntPtr = GetWindowDC(hWnd2)
+        Dim hWndActive As IntPtr = GetForegroundWindow()
+        Dim hDC As IntPtr = GetWindowDC(hWndActive)
         Dim winRect As RECT = New RECT()
-        GetWindowRect(hWnd2, winRect)
-        Dim myBitmap2 As Bitmap = New Bitmap(winRect.right - winRect.left, winRect.bottom - winRect.top)
-        Dim g As Graphics = Graphics.FromImage(myBitmap2)
+        GetWindowRect(hWndActive, winRect)
+        Dim myBitmap As Bitmap = New Bitmap(winRect.right - winRect.left, winRect.bottom - winRect.top)
+        Dim g As Graphics = Graphics.FromImage(myBitmap)
         g.CopyFromScreen(New Point(winRect.left, winRect.top), _
-                         New Point(0, 0), myBitmap2.Size)
+                         New Point(0, 0), myBitmap.Size)
         ' 描画リソースの解放
         g.Dispose()
-        ReleaseDC(hWnd2, hDC)
+        ReleaseDC(hWndActive, hDC)
         If picMain.Image IsNot Nothing Then picMain.Image.Dispose()
-        picMain.Image = myBitmap2
+        picMain.Image = myBitmap
     End Sub
 
     Private Sub printImage()
-        Dim myBitmap2 = CType(picMain.Image, Bitmap)
+        Dim myBitmap = CType(picMain.Image, Bitmap)
         'イメージの色を調査していって、最初に黒くない所があったら、そこに Position 
-        Dim xMargin As Double
-        Dim yMargin As Double
+        Dim ySpan As Double
+        Dim xSpan As Double
         Dim xCurrent As Double
         Dim yCurrent As Double
         Dim bColor As Boolean
         Dim myColor As Color
-        xMargin = myBitmap2.Size.Height / 4 * 3 - myBitmap2.Size.Height / 4
-        yMargin = myBitmap2.Size.Width / 4 * 3 - myBitmap2.Size.Width / 4
+        ySpan = myBitmap.Size.Height / 4 * 3 - myBitmap.Size.Height / 4
+        xSpan = myBitmap.Size.Width / 4 * 3 - myBitmap.Size.Width / 4
         bColor = False
         ' Samples a 5×5 grid over the middle half of the image. For 1920×1080, y runs from 270 to
         ' 810 in steps of 135, and x runs from 480 to 1440 in steps of 240.
-        For yCurrent = myBitmap2.Size.Height / 4 To myBitmap2.Size.Height / 4 * 3 Step xMargin / 4
-            For xCurrent = myBitmap2.Size.Width / 4 To myBitmap2.Size.Width / 4 * 3 Step yMargin / 4
-                myColor = myBitmap2.GetPixel(xCurrent, yCurrent)
+        For yCurrent = myBitmap.Size.Height / 4 To myBitmap.Size.Height / 4 * 3 Step ySpan / 4
+            For xCurrent = myBitmap.Size.Width / 4 To myBitmap.Size.Width / 4 * 3 Step xSpan / 4
+                myColor = myBitmap.GetPixel(xCurrent, yCurrent)
                 ' Byte.ToString has no leading zeros, so the joined text equals "000" only for
                 ' pure black (0,0,0).
                 If myColor.R.ToString & myColor.G.ToString & myColor.B.ToString <> "000" Then 'RGBでの確認を行う
@@ -217,7 +217,7 @@ Public Class frmMain
                 End If
                 ' Names are timestamped to the second, so two saves within the same second map to
                 ' the same file name.
-                myBitmap2.Save(Path.Combine(sDir3, Format(Now(), "yyyy年MM月dd日HH時mm分ss秒") & ".png"), ImageFormat.Png)
+                myBitmap.Save(Path.Combine(sDir3, Format(Now(), "yyyy年MM月dd日HH時mm分ss秒") & ".png"), ImageFormat.Png)
             Else
                 ' Static across calls, so a second output request while the printer dialog is open
                 ' returns without printing.
